@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' One page of a DNT pen-data file. The file is little-endian: a header of eleven 32-bit
 ''' integers (Version, DecVersion, FirmVer, Hard, InkID, DotPerInch, PageW, PageH, Rotation,

@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' The library's error log. ErrLog appends one line per call to LogFileName, creating the
 ''' file's folder when it is missing. A failed write is dropped, so logging never throws back

@@ -1,5 +1,3 @@
-Imports System.Drawing
-
 ''' <summary>
 ''' One photo held by clsImgDatas. The draws lay it out into DTop, DLeft, DWidth and DHeight,
 ''' in bitmap pixels, unless FlotImage keeps the position it already has.

@@ -1,8 +1,3 @@
-Imports System.Drawing
-Imports System.Drawing.Imaging
-Imports System.IO
-Imports Xunit
-
 Public Class DntFileLibTests
     Private Const A4W As Integer = 23386
     Private Const A4H As Integer = 16535
