@@ -131,6 +131,10 @@ Public Class DntFileLibTests
     <Fact>
     Public Sub DrawImageDrawsStrokesInPenColoursOverWhite()
         Dim objImgs As New clsImgDatas
+        With objImgs.HccDataSelects.Add()
+            .DataFlag = 1
+            .DTop = 100 : .DLeft = 100 : .DWidth = 20 : .DHight = 20
+        End With
         objImgs.fnDrawImage(LoadA4(), 100)
         Assert.Equal(New Size(2970, 2100), objImgs.BmpObject.Size)
         Assert.Equal(Color.Black.ToArgb(), Pixel(objImgs, 381, 254))
@@ -139,6 +143,13 @@ Public Class DntFileLibTests
         ' The pen lift leaves no line from the end of one stroke to the start of the next.
         Assert.Equal(Color.White.ToArgb(), Pixel(objImgs, 381, 381))
         Assert.Equal(Color.White.ToArgb(), Pixel(objImgs, 2000, 1500))
+        ' A selected field is outlined, not filled.
+        Assert.Equal(Color.Green.ToArgb(), Pixel(objImgs, 1100, 1000))
+        Assert.Equal(Color.White.ToArgb(), Pixel(objImgs, 1100, 1100))
+        ' Below ratio 50 the black pen of width 2 is widened to 5.
+        Assert.Equal(Color.White.ToArgb(), Pixel(objImgs, 381, 256))
+        objImgs.fnDrawImage(LoadA4(), 40)
+        Assert.Equal(Color.Black.ToArgb(), Pixel(objImgs, 381, 256))
     End Sub
 
     <Fact>
