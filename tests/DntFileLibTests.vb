@@ -32,9 +32,9 @@ Public Class DntFileLibTests
         Return strFile
     End Function
 
-    Private Shared Function LoadA4() As DntData
+    Private Shared Function LoadPage(Optional ByVal intPageW As Integer = A4W, Optional ByVal intPageH As Integer = A4H) As DntData
         Dim objDnt As New DntData
-        objDnt.LoadDntDataFile(WriteDnt(A4W, A4H, Strokes), False, 0)
+        objDnt.LoadDntDataFile(WriteDnt(intPageW, intPageH, Strokes), False, 0)
         Return objDnt
     End Function
 
@@ -110,8 +110,7 @@ Public Class DntFileLibTests
     <InlineData(20236, 28661, enmPaperSize.enmB4, enmPaper.enmVer)>
     <InlineData(10000, 10000, enmPaperSize.enmFree, enmPaper.enmVer)>
     Public Sub LoadDntDataFileNamesThePaper(ByVal intPageW As Integer, ByVal intPageH As Integer, ByVal intSize As enmPaperSize, ByVal intDir As enmPaper)
-        Dim objDnt As New DntData
-        objDnt.LoadDntDataFile(WriteDnt(intPageW, intPageH, Strokes), True, 0)
+        Dim objDnt As DntData = LoadPage(intPageW, intPageH)
         Assert.Equal(intSize, objDnt.PPSize)
         Assert.Equal(intDir, objDnt.PPDir)
         Assert.Equal(intDir = enmPaper.enmHol, objDnt.PaperDirection)
@@ -121,8 +120,7 @@ Public Class DntFileLibTests
     <InlineData(A4W, A4H, 100, 291, 206)>
     <InlineData(11654, 16535, 50, 74, 105)>
     Public Sub ScaleModeSizesThePicture(ByVal intPageW As Integer, ByVal intPageH As Integer, ByVal lngRatio As Long, ByVal intW As Integer, ByVal intH As Integer)
-        Dim objDnt As New DntData
-        objDnt.LoadDntDataFile(WriteDnt(intPageW, intPageH, Strokes), False, 0)
+        Dim objDnt As DntData = LoadPage(intPageW, intPageH)
         Dim objImgs As New clsImgDatas
         objImgs.sbChangeScaleMode(objDnt, lngRatio)
         Assert.Equal({intW, intH}, {objImgs.PicWidth, objImgs.PicHeight})
@@ -135,7 +133,7 @@ Public Class DntFileLibTests
             .DataFlag = 1
             .DTop = 100 : .DLeft = 100 : .DWidth = 20 : .DHight = 20
         End With
-        objImgs.fnDrawImage(LoadA4(), 100)
+        objImgs.fnDrawImage(LoadPage(), 100)
         Assert.Equal(New Size(2970, 2100), objImgs.BmpObject.Size)
         Assert.Equal(Color.Black.ToArgb(), Pixel(objImgs, 381, 254))
         Assert.Equal(Color.Blue.ToArgb(), Pixel(objImgs, 381, 508))
@@ -148,7 +146,7 @@ Public Class DntFileLibTests
         Assert.Equal(Color.White.ToArgb(), Pixel(objImgs, 1100, 1100))
         ' Below ratio 50 the black pen of width 2 is widened to 5.
         Assert.Equal(Color.White.ToArgb(), Pixel(objImgs, 381, 256))
-        objImgs.fnDrawImage(LoadA4(), 40)
+        objImgs.fnDrawImage(LoadPage(), 40)
         Assert.Equal(Color.Black.ToArgb(), Pixel(objImgs, 381, 256))
     End Sub
 
@@ -160,7 +158,7 @@ Public Class DntFileLibTests
         End Using
         Dim objImgs As New clsImgDatas
         objImgs.BackGroundTifFile = strTif
-        objImgs.fnDrawImageEx(LoadA4(), 100)
+        objImgs.fnDrawImageEx(LoadPage(), 100)
         Assert.Equal(Color.Olive.ToArgb(), Pixel(objImgs, 2000, 1500))
         Assert.Equal(Color.Red.ToArgb(), Pixel(objImgs, 381, 762))
     End Sub
@@ -175,7 +173,7 @@ Public Class DntFileLibTests
         With objImgs.HccDataSelects.Add("other")
             .DTop = 150 : .DLeft = 150 : .DWidth = 20 : .DHight = 20
         End With
-        Dim objDnt As DntData = LoadA4()
+        Dim objDnt As DntData = LoadPage()
 
         objImgs.fnDrawImageExDb(objDnt, 100)
         Dim objFill As Color = objImgs.BmpObject.GetPixel(1100, 1100)
@@ -203,7 +201,7 @@ Public Class DntFileLibTests
         Dim objImgs As New clsImgDatas
         Dim objPhoto As clsImgData = objImgs.Add("p")
         objPhoto.ImageJpeg = Photo(Color.Lime)
-        objImgs.fnDrawImage(LoadA4(), 100)
+        objImgs.fnDrawImage(LoadPage(), 100)
         ' The 1485 by 2100 photo area less a 100 margin is 1285 by 1900; a 4:3 photo fits its width.
         Assert.Equal({100.0F, 568.0F, 1285.0F, 964.0F}, {objPhoto.DLeft, objPhoto.DTop, objPhoto.DWidth, objPhoto.DHeight})
         Assert.Equal(Color.Lime.ToArgb(), Pixel(objImgs, 700, 1000))
@@ -211,7 +209,7 @@ Public Class DntFileLibTests
 
         objImgs.DeleteAllCollection()
         Assert.Equal(0, objImgs.Count)
-        objImgs.fnDrawImage(LoadA4(), 100)
+        objImgs.fnDrawImage(LoadPage(), 100)
         Assert.Equal(Color.White.ToArgb(), Pixel(objImgs, 700, 1000))
     End Sub
 
@@ -225,7 +223,7 @@ Public Class DntFileLibTests
         For intI As Integer = 1 To 2
             objImgs.Add().ImageJpeg = Photo(Color.Gray)
         Next
-        objImgs.fnDrawImage(LoadA4(), 100)
+        objImgs.fnDrawImage(LoadPage(), 100)
 
         Assert.Equal({2000.0F, 1500.0F, 40.0F}, {objFlot.DLeft, objFlot.DTop, objFlot.DWidth})
         Assert.Equal(Color.Lime.ToArgb(), Pixel(objImgs, 2020, 1515))
@@ -245,7 +243,7 @@ Public Class DntFileLibTests
     <InlineData(enmImgFileType.enmPdf, "Jpeg")>
     Public Sub SaveImageWritesEachType(ByVal intType As enmImgFileType, ByVal strFormat As String)
         Dim objImgs As New clsImgDatas
-        objImgs.fnDrawImage(LoadA4(), 100)
+        objImgs.fnDrawImage(LoadPage(), 100)
         Dim strFile As String = TempPath(".img")
         Assert.Equal(1L, objImgs.fnSaveImage(strFile, 80, intType))
         Using objSaved As Image = Image.FromFile(strFile)
@@ -301,7 +299,7 @@ Public Class DntFileLibTests
         objImgs.PenBlackWidth = 9
         objImgs.PenBlackWidth = 0
         objImgs.PenBlackWidth = -2
-        objImgs.fnDrawImage(LoadA4(), 100)
+        objImgs.fnDrawImage(LoadPage(), 100)
         Assert.Equal(ColorTranslator.ToOle(Color.Lime), CInt(objImgs.PenBlackColor))
         Assert.Equal(Color.Lime.ToArgb(), Pixel(objImgs, 381, 258))
     End Sub
