@@ -517,10 +517,10 @@ SBtm:
         intImgWidth = objImg.ImageJpeg.Width
         intImgHight = objImg.ImageJpeg.Height
 
-        ' Both branches are the same. Only the box shape decides: a box taller than wide matches
-        ' the box width, any other box matches the box height.
+        ' Both branches are the same. A box taller than the photo for its width matches the box
+        ' width, any other box matches the box height, so the photo never leaves the box.
         If intImgHight - intImgWidth > 0 Then
-            If intPicH - intPicW > 0 Then
+            If intPicH * intImgWidth - intPicW * intImgHight > 0 Then
                 intWidth = intPicW
                 intHight = (intPicW * intImgHight) / intImgWidth
             Else
@@ -528,7 +528,7 @@ SBtm:
                 intHight = intPicH
             End If
         Else
-            If intPicH - intPicW > 0 Then
+            If intPicH * intImgWidth - intPicW * intImgHight > 0 Then
                 intWidth = intPicW
                 intHight = (intPicW * intImgHight) / intImgWidth
             Else
@@ -869,6 +869,7 @@ SBtm:
                             sngPointX = sngX
                             sngPointY = sngY
                         End If
+                        If blnPen = False Then pPen1.Dispose()
 
                     End If
 
@@ -1052,6 +1053,7 @@ SBtm:
                         grp.FillRectangle(gBrush, lngDX, lngDY, intWidth, intHight)
                         grp.DrawRectangle(Pens.OrangeRed, lngDX, lngDY, intWidth, intHight)
                     End If
+                    gBrush.Dispose()
                 End If
             Next
 
@@ -1092,6 +1094,7 @@ SBtm:
                             sngPointX = sngX
                             sngPointY = sngY
                         End If
+                        If blnPen = False Then pPen1.Dispose()
 
                     End If
 
@@ -1167,7 +1170,7 @@ SBtm:
             End If
 
             ' Stroke offsets come from the parameters rather than DefX and DefY, and are
-            ' multiplied by 10 in fnDrawDntBmp.
+            ' multiplied by 10 in fnDrawDntBmpExDb.
             sngDX = intDx
             sngDY = intDy
             If objDnt.DntFileName.Length = 0 Then
@@ -1192,7 +1195,7 @@ SBtm:
             If (objDnt.DntH = 0) Or (objDnt.DntW = 0) Then
             Else
                 pPen = Pens.Black
-                lngResult = fnDrawDntBmp(objDnt, graphicsImage, intWidth, intHeight, sngDX, sngDY, intPenWidth, , pPen, , blnPrt)
+                lngResult = fnDrawDntBmpExDb(objDnt, graphicsImage, intWidth, intHeight, sngDX, sngDY, intPenWidth, , pPen, , blnPrt)
                 intDefDx = mintDefX * 10
                 intDefDy = mintDefY * 10
             End If
@@ -1404,6 +1407,7 @@ SBtm:
         '履歴: 2006/09/19　描画したビットマップの保存
         '---------------------------------------------------------------------------
         fnSaveImage = 0
+        If mobjBmpObject Is Nothing Then Exit Function
         Try
             SaveImage(mobjBmpObject, strSaveFileName, intQuality, intImgType)
             fnSaveImage = 1
@@ -1413,8 +1417,8 @@ SBtm:
         End Try
     End Function
     ''' <summary>
-    ''' A Nothing bitmap is a no-op. Quality applies only to JPEG, and any unlisted type is saved as
-    ''' JPEG with the default quality.
+    ''' A Nothing bitmap is a no-op. A failed save is logged and thrown again. Quality applies only
+    ''' to JPEG, and any unlisted type is saved as JPEG with the default quality.
     ''' </summary>
     Public Shared Sub SaveImage(ByVal objBmp As Bitmap, ByVal strSaveFileName As String, ByVal intQuality As Integer, Optional ByVal intImgType As enmImgFileType = enmImgFileType.enmJpg)
         If objBmp Is Nothing Then
@@ -1460,6 +1464,7 @@ SBtm:
 
         Catch ex As Exception
             Call gobjLogging.ErrLog(-1, "ERR", " clsImgDatas.SaveImage[" & ex.Message & "]", "")
+            Throw
         End Try
     End Sub
     '-----------------------------------------------------------------------

@@ -194,6 +194,14 @@ Public Class DntFileLibTests
         Assert.Equal(enmPaperSize.enmA4, objImgs.PaperSize)
         Assert.Equal(enmPaper.enmHol, objImgs.PaperDir)
         Assert.Equal(Color.Blue.ToArgb(), Pixel(objImgs, 381, 508))
+        ' Pens keep their width 2, and a selected field is left out when printing.
+        Assert.Equal(Color.White.ToArgb(), Pixel(objImgs, 381, 256))
+        With objImgs.HccDataSelects.Add()
+            .DataFlag = 1
+            .DTop = 100 : .DLeft = 100 : .DWidth = 20 : .DHight = 20
+        End With
+        objImgs.fnDrawImageExBe(WriteDnt(A4W, A4H, Strokes), 100, , , , True)
+        Assert.Equal(Color.White.ToArgb(), Pixel(objImgs, 1100, 1000))
     End Sub
 
     <Fact>
@@ -211,6 +219,12 @@ Public Class DntFileLibTests
         Assert.Equal(0, objImgs.Count)
         objImgs.fnDrawImage(LoadPage(), 100)
         Assert.Equal(Color.White.ToArgb(), Pixel(objImgs, 700, 1000))
+
+        ' A photo taller than the area for its width fits the area's height.
+        objPhoto = objImgs.Add("tall")
+        objPhoto.ImageJpeg = New Bitmap(100, 300)
+        objImgs.fnDrawImage(LoadPage(), 100)
+        Assert.Equal({100.0F, 633.0F, 1900.0F}, {objPhoto.DTop, objPhoto.DWidth, objPhoto.DHeight})
     End Sub
 
     <Fact>
@@ -253,10 +267,15 @@ Public Class DntFileLibTests
     End Sub
 
     <Fact>
-    Public Sub SaveImageWithoutBitmapWritesNothing()
+    Public Sub SaveImageWithoutBitmapOrFolderWritesNothing()
         Dim strFile As String = TempPath(".jpg")
         clsImgDatas.SaveImage(Nothing, strFile, 80)
+        Dim objImgs As New clsImgDatas
+        Assert.Equal(0L, objImgs.fnSaveImage(strFile, 80))
         Assert.False(File.Exists(strFile))
+
+        objImgs.fnDrawImage(LoadPage(), 100)
+        Assert.Equal(-1L, objImgs.fnSaveImage(Path.Combine(TempPath(""), "page.jpg"), 80))
     End Sub
 
     <Fact>
