@@ -189,8 +189,9 @@ Public Class DntFileLibTests
     <Fact>
     Public Sub DrawImageExBeLoadsTheFileItself()
         Dim objImgs As New clsImgDatas
+        Dim strFile As String = WriteDnt(A4W, A4H, Strokes)
         Assert.Equal(0L, objImgs.fnDrawImageExBe(TempPath(".dnt"), 100))
-        Assert.Equal(1L, objImgs.fnDrawImageExBe(WriteDnt(A4W, A4H, Strokes), 100))
+        Assert.Equal(1L, objImgs.fnDrawImageExBe(strFile, 100))
         Assert.Equal(enmPaperSize.enmA4, objImgs.PaperSize)
         Assert.Equal(enmPaper.enmHol, objImgs.PaperDir)
         Assert.Equal(Color.Blue.ToArgb(), Pixel(objImgs, 381, 508))
@@ -200,7 +201,7 @@ Public Class DntFileLibTests
             .DataFlag = 1
             .DTop = 100 : .DLeft = 100 : .DWidth = 20 : .DHight = 20
         End With
-        objImgs.fnDrawImageExBe(WriteDnt(A4W, A4H, Strokes), 100, , , , True)
+        objImgs.fnDrawImageExBe(strFile, 100, , , , True)
         Assert.Equal(Color.White.ToArgb(), Pixel(objImgs, 1100, 1000))
     End Sub
 
