@@ -575,8 +575,6 @@ SBtm:
         Dim pPen As Pen
         Dim sngDX As Single = 0
         Dim sngDY As Single = 0
-        Dim blnStop As Boolean = False
-        Dim blnSubmit As Boolean = False
         Dim intPenWidth As Integer
 
         Try
@@ -667,8 +665,6 @@ SBtm:
         Dim pPen As Pen
         Dim sngDX As Single = 0
         Dim sngDY As Single = 0
-        Dim blnStop As Boolean = False
-        Dim blnSubmit As Boolean = False
         Dim intPenWidth As Integer
 
         Try
@@ -739,57 +735,22 @@ SBtm:
     Private Function fnDrawDntBmp(ByRef objDnt As DntData, ByRef grp As Graphics, ByVal intBmpWidth As Integer, ByVal intBmpHeight As Integer, ByVal sngDX As Single, ByVal SngDY As Single, Optional ByVal intPenWidth As Integer = 5, Optional ByVal blnPen As Boolean = False, Optional ByRef pPen As Pen = Nothing, Optional ByRef intSleep As Integer = 0, Optional intRatio As Integer = 100) As Long
 
 
-        Dim drnDrawData
-        Dim lngCnt As Long
-        Dim lngTmpCntInLine As Long
-        Dim lngPntX As Long
-        Dim lngPntY As Long
         Dim intHight As Integer
         Dim intWidth As Integer
-        Dim intX As Integer
-        Dim intY As Integer
         Dim pPen1 As Pen
 
         Dim lngDX As Integer
         Dim lngDY As Integer
         Dim lngCntInLine As Long
         Dim lngCntGoL As Long
-        Dim sngRatioX As Single = 0
-        Dim sngRatioY As Single = 0
-        Dim sngDrawX As Single = 0
-        Dim sngDrawY As Single = 0
-        Dim sngDrawSx As Single = 0
-        Dim sngDrawSy As Single = 0
-        Dim lngDrawType As Long
-        Dim blnJyoHai As Boolean
-
-
-        lngTmpCntInLine = 0
 
         Dim sngPointX As Single = 0
         Dim sngPointY As Single = 0
-        Dim sngRatio As Single = 0
-        Dim lngTmpCntGoL As Long
         Dim objData As clsDntDataItem
         Dim objRecData As clsDataValue
-        Dim sngBaseWidth As Single
-        Dim sngBaseHeight As Single
-        Dim sngWidthRatio As Single
-        Dim sngHeightRatio As Single
-        Dim sngTmp As Single
-        Dim sngTmp1 As Single = 0
-        Dim sngTmp2 As Single = 0
-        Dim sngDividePaperRatio As Single = 0
-
-        Dim sngAsM As Single = 0
-        Dim sngAsD As Single = 0
-
-        Dim sngSelRatio As Single
 
         Dim sngBEx As Single '書き出されたイメージと表示されているイメージの倍率　X
         Dim sngBEy As Single '書き出されたイメージと表示されているイメージの倍率　Y
-
-        lngDrawType = 0
 
         Try
 
@@ -800,14 +761,6 @@ SBtm:
             ' before it is added to each point.
             sngDX = sngDX * 10
             sngDY = SngDY * 10
-
-            sngRatioX = objDnt.DntW / objDnt.PaperW
-            sngRatioY = objDnt.DntH / objDnt.PaperH
-            If objDnt.PaperDirection = True Then
-                sngTmp = sngRatioX
-                sngRatioX = sngRatioY
-                sngRatioY = sngTmp
-            End If
 
             ' HccDataSelects must not be Nothing here. The exception would end the method before
             ' any stroke is drawn.
@@ -835,10 +788,8 @@ SBtm:
                     ' Colour code 0 lifts the pen. The next inked point starts a new line instead
                     ' of joining the previous one.
                     If objData.PenColor = 0 Then
-                        blnJyoHai = False    '乗り換え=FALSE
                         lngCntInLine = 0
                     Else
-                        blnJyoHai = True
                         If blnPen = True Then
                             If pPen Is Nothing Then
                                 pPen1 = Pens.Black  '--<20060906>----
@@ -854,7 +805,6 @@ SBtm:
                         ' point draws a segment from the previous point with the current point's
                         ' pen.
                         If lngCntInLine = 1 Then
-                            lngTmpCntInLine = lngTmpCntInLine + 1
                             ' Pen coordinates are scaled by 0.127 and then offset. PenX 1000 with
                             ' DefX 3 lands at 1000 * 0.127 + 30 = 157.
                             sngPointX = objData.PenX * sngBEx + sngDX
@@ -895,8 +845,6 @@ SBtm:
         Dim pPen As Pen
         Dim sngDX As Single = 0
         Dim sngDY As Single = 0
-        Dim blnStop As Boolean = False
-        Dim blnSubmit As Boolean = False
         Dim intPenWidth As Integer
 
         Try
@@ -970,57 +918,22 @@ SBtm:
     Private Function fnDrawDntBmpExDb(ByRef objDnt As DntData, ByRef grp As Graphics, ByVal intBmpWidth As Integer, ByVal intBmpHeight As Integer, ByVal sngDX As Single, ByVal SngDY As Single, Optional ByVal intPenWidth As Integer = 5, Optional ByVal blnPen As Boolean = False, Optional ByRef pPen As Pen = Nothing, Optional ByRef intSleep As Integer = 0, Optional ByVal blnPrt As Boolean = False) As Long
 
 
-        Dim drnDrawData As Object
-        Dim lngCnt As Long
-        Dim lngTmpCntInLine As Long
-        Dim lngPntX As Long
-        Dim lngPntY As Long
         Dim intHight As Integer
         Dim intWidth As Integer
-        Dim intX As Integer
-        Dim intY As Integer
         Dim pPen1 As Pen
 
         Dim lngDX As Integer
         Dim lngDY As Integer
         Dim lngCntInLine As Long
         Dim lngCntGoL As Long
-        Dim sngRatioX As Single = 0
-        Dim sngRatioY As Single = 0
-        Dim sngDrawX As Single = 0
-        Dim sngDrawY As Single = 0
-        Dim sngDrawSx As Single = 0
-        Dim sngDrawSy As Single = 0
-        Dim lngDrawType As Long
-        Dim blnJyoHai As Boolean
-
-
-        lngTmpCntInLine = 0
 
         Dim sngPointX As Single = 0
         Dim sngPointY As Single = 0
-        Dim sngRatio As Single = 0
-        Dim lngTmpCntGoL As Long
         Dim objData As clsDntDataItem
         Dim objRecData As clsDataValue
-        Dim sngBaseWidth As Single
-        Dim sngBaseHeight As Single
-        Dim sngWidthRatio As Single
-        Dim sngHeightRatio As Single
-        Dim sngTmp As Single
-        Dim sngTmp1 As Single = 0
-        Dim sngTmp2 As Single = 0
-        Dim sngDividePaperRatio As Single = 0
-
-        Dim sngAsM As Single = 0
-        Dim sngAsD As Single = 0
-
-        Dim sngSelRatio As Single
 
         Dim sngBEx As Single '書き出されたイメージと表示されているイメージの倍率　X
         Dim sngBEy As Single '書き出されたイメージと表示されているイメージの倍率　Y
-
-        lngDrawType = 0
 
         Try
 
@@ -1030,17 +943,8 @@ SBtm:
             sngDX = sngDX * 10
             sngDY = SngDY * 10
 
-            sngRatioX = objDnt.DntW / objDnt.PaperW
-            sngRatioY = objDnt.DntH / objDnt.PaperH
-            If objDnt.PaperDirection = True Then
-                sngTmp = sngRatioX
-                sngRatioX = sngRatioY
-                sngRatioY = sngTmp
-            End If
-
             For Each objRecData In mvarHccDataSelects
                 If objRecData.DataFlag = 1 Then
-                    pPen1 = sbSetPenColor(4, intPenWidth)
                     lngDY = objRecData.DTop * 10
                     lngDX = objRecData.DLeft * 10
                     intWidth = objRecData.DWidth * 10
@@ -1065,10 +969,8 @@ SBtm:
                     Exit For
                 Else
                     If objData.PenColor = 0 Then
-                        blnJyoHai = False    '乗り換え=FALSE
                         lngCntInLine = 0
                     Else
-                        blnJyoHai = True
                         If blnPen = True Then
                             If pPen Is Nothing Then
                                 pPen1 = Pens.Black  '--<20060906>----
@@ -1081,7 +983,6 @@ SBtm:
 
                         lngCntInLine = lngCntInLine + 1
                         If lngCntInLine = 1 Then
-                            lngTmpCntInLine = lngTmpCntInLine + 1
                             sngPointX = objData.PenX * sngBEx + sngDX
                             sngPointY = objData.PenY * sngBEy + SngDY
                         Else
@@ -1123,9 +1024,7 @@ SBtm:
         Dim pPen As Pen
         Dim sngDX As Single = 0
         Dim sngDY As Single = 0
-        Dim blnStop As Boolean = False
         Dim objDnt As DntData
-        Dim blnSubmit As Boolean = False
         Dim intPenWidth As Integer
 
         Try
