@@ -1131,7 +1131,7 @@ SBtm:
         ' Codes 1, 2 and 3 take the stored black, blue and red colour and that colour's own width,
         ' ignoring intPenWidth. Any other code gives a white pen of width intPenWidth.
         Select Case PenColor
-            Case 1
+            Case enmColor.enmBlack
                 objColor = mlngPenBlackColor
                 intPenWidth = mlngPenBlackWidth
                 ' Below ratio 50, thin pens are widened to 5. For example, ratio 40 with black
@@ -1140,13 +1140,13 @@ SBtm:
                 If (intRatio < 50 And intPenWidth < 5) Then intPenWidth = 5  '一時的変更
                 PenSet = New System.Drawing.Pen(objColor, intPenWidth)
                 Return (PenSet)
-            Case 2
+            Case enmColor.enmBlue
                 objColor = mlngPenBlueColor
                 intPenWidth = mlngPenBlueWidth
                 If (intRatio < 50 And intPenWidth < 4) Then intPenWidth = 5  '一時的変更
                 PenSet = New System.Drawing.Pen(objColor, intPenWidth)
                 Return (PenSet)
-            Case 3
+            Case enmColor.enmRed
                 objColor = mlngPenRedColor
                 intPenWidth = mlngPenRedWidth
                 If (intRatio < 50 And intPenWidth < 4) Then intPenWidth = 5   '一時的変更
