@@ -951,7 +951,7 @@ SBtm:
                     intHight = objRecData.DHight * 10
                     ' Alpha 128 is half opacity, so the form and strokes under a selected field
                     ' stay visible.
-                    Dim gBrush As Object = New SolidBrush(Color.FromArgb(128, mlngSelColor))
+                    Dim gBrush As New SolidBrush(Color.FromArgb(128, mlngSelColor))
                     'fillrectanle=<塗りつぶし四角形を描画する。>
                     If blnPrt = False Then
                         grp.FillRectangle(gBrush, lngDX, lngDY, intWidth, intHight)
@@ -1280,9 +1280,7 @@ SBtm:
     End Sub
 
     Public Sub DeleteAllCollection()
-        Dim intCnt As Integer
-
-        intCnt = fnRemoveMember(mCol)
+        fnRemoveMember(mCol)
     End Sub
 
     Private Function fnRemoveMember(ByRef objCol As Collection) As Integer
@@ -1326,8 +1324,6 @@ SBtm:
 
         Dim ep As EncoderParameters
         Dim qualityParam As EncoderParameter
-        Dim exts As String
-        Dim ext As String
         Dim jpegEncoder As ImageCodecInfo
 
 
@@ -1342,10 +1338,6 @@ SBtm:
                     ep.Param(0) = qualityParam
                     'イメージのエンコード情報、コーデックを取得する
                     jpegEncoder = GetEncoderInfo("image/jpeg")
-                    'jpegの拡張子を取得する
-                    exts = jpegEncoder.FilenameExtension
-                    ext = exts.Split(CChar(";"))(0)
-                    ext = Path.GetExtension(ext).ToLower()
                     'jpegで保存
                     objBmp.Save(strSaveFileName, jpegEncoder, ep)
                 Case enmImgFileType.enmBmp
@@ -1376,7 +1368,7 @@ SBtm:
     '       を持つコーデックを検索する。
     '->適切なコーデックが存在しない場合にはnullを返す。
     '-----------------------------------------------------------------------
-    Private Shared Function GetEncoderInfo(ByVal mineType As String) As ImageCodecInfo
+    Private Shared Function GetEncoderInfo(ByVal mimeType As String) As ImageCodecInfo
         Dim objEncoder As ImageCodecInfo
 
         '-----<ｴﾗｰﾄﾗｯﾌﾟ>-----
@@ -1388,7 +1380,7 @@ SBtm:
 
         For Each objEncoder In encoders
             ' The MIME type comparison is exact and case-sensitive.
-            If objEncoder.MimeType = mineType Then
+            If objEncoder.MimeType = mimeType Then
                 Return objEncoder
             End If
         Next
@@ -1407,7 +1399,6 @@ SBtm:
                            ByVal intDefY As Integer,
                            ByRef intResX As Integer,
                            ByRef intResY As Integer)
-        Dim sngTmp As Single = 0
     End Sub
     ''' <summary>
     ''' Converts an offset from draw size to base size. DefX 10 with base 2000 and draw 1000 gives
